@@ -1,4 +1,4 @@
-Module GLModule
+Public Module GLModule
     Dim mQuery, mstrPass As String
     Dim mvochtype, mvochno As String
 
