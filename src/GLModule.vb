@@ -70,24 +70,24 @@ Public Module GLModule
         mQuery &= "from ("
 
         mQuery &= "select sum(isnull(a.openamnt,0)) as closamnt "
-        mQuery &= "from glaccts a "
+        mQuery &= "from glaccts" & sYearTag & " a "
         mQuery &= "where (a.iscancel is null or a.iscancel<=0) and a.acctcode='" & Replace(m_glcode & "", "'", "''") & "' "
         ' UNION ALL keeps the partial sums even when two of them are equal, where UNION would drop
         ' the duplicates.
         mQuery &= "union all "
 
         mQuery &= "select sum(isnull(a.amount,0)*a.drcrsign) as closamnt "
-        mQuery &= "from gltran a "
+        mQuery &= "from gltran" & sYearTag & " a "
         mQuery &= "where (a.iscancel is null or a.iscancel<=0) and a.acctcode='" & Replace(m_glcode & "", "'", "''") & "' "
         mQuery &= "union all "
 
         mQuery &= "select sum(isnull(a.dramount,0)) as closamnt "
-        mQuery &= "from gltranlink a "
+        mQuery &= "from gltranlink" & sYearTag & " a "
         mQuery &= "where (a.iscancel is null or a.iscancel<=0) and a.dracctcode='" & Replace(m_glcode & "", "'", "''") & "' "
         mQuery &= "union all "
 
         mQuery &= "select sum(isnull(a.cramount,0)*-1) as closamnt "
-        mQuery &= "from gltranlink a "
+        mQuery &= "from gltranlink" & sYearTag & " a "
         mQuery &= "where (a.iscancel is null or a.iscancel<=0) and a.cracctcode='" & Replace(m_glcode & "", "'", "''") & "' "
 
         mQuery &= ") dt "

@@ -1,7 +1,8 @@
 ' Runs against the database that stubs/sqlserver.sh creates; each test loads the data below anew.
 Public Class GLTests
     Const mConnStr = "Host=localhost;Username=postgres;Password=postgres;Database=gl"
-    Const mData = "truncate dmmast, glmast, glaccts, adbranches, glacctgroup, glAcctType, glcontrols, gltran, gltranlink;
+    Const mData = "create table if not exists glaccts25 (like glaccts); create table if not exists gltran25 (like gltran); create table if not exists gltranlink25 (like gltranlink);
+truncate glaccts25, gltran25, gltranlink25, dmmast, glmast, glaccts, adbranches, glacctgroup, glAcctType, glcontrols, gltran, gltranlink;
 insert into dmmast values ('JV',1,'250300017'),('JV',1,'250300009'),('JV',2,'250300050'),('PV',1,'250300070'),('JV',1,'250400090');
 insert into glmast values ('JV',1,'250300005');
 insert into glaccts values ('C1','Zeta',1,'CUSTOMERS',2,1000,0),('C2','Alpha',1,'CUSTOMERS',2,null,null),
@@ -19,6 +20,7 @@ insert into gltranlink values ('C1',200,'B1',200,0),('B1',50,'C1',50,0),('C2',15
         dsnCompType = "Npgsql"
         dsnCompStr = mConnStr
         sBranCode = "1"
+        sYearTag = ""
         Using mconn As New NpgsqlConnection(mConnStr)
             mconn.Open()
             Call New NpgsqlCommand(mData, mconn).ExecuteNonQuery()
@@ -68,6 +70,9 @@ insert into gltranlink values ('C1',200,'B1',200,0),('B1',50,'C1',50,0),('C2',15
 
     <Fact> Sub GetGLBalanceAddsOpeningAndLinksLeavingOutCancelled()
         Assert.Equal(1150.0, GetGLBalance("C1"))
+        ' Year 25's tables are empty.
+        sYearTag = "25"
+        Assert.Equal(0.0, GetGLBalance("C1") + GetGLBalance("C2"))
     End Sub
 
     <Fact> Sub GetGLBalanceSignsEntriesAndKeepsEqualSums()
